@@ -1,11 +1,12 @@
 #!/usr/bin/env bash
 # Builds and starts the wizard in a run folder outside the source tree (default ~/torrora-run),
-# under Xvfb when there is no display.
+# on the stand-ins from stubs/, under Xvfb when there is no display.
 set -e
 [ -n "$DISPLAY" ] || exec xvfb-run -a "$0" "$@"
 root=$(cd "$(dirname "$0")" && pwd)
-run=${1:-$HOME/torrora-run}
+run=$(realpath -m "${1:-$HOME/torrora-run}")
 dotnet build -v q "$root/src"
-mkdir -p "$run"
+"$root/stubs/windows-host.sh" "$run"
+trap 'cd / && umount "$run"' EXIT
 cd "$run"
-mono "$root/src/bin/Debug/net48/TorroRa.exe"
+MONO_REGISTRY_PATH=$run/registry mono "$root/src/bin/Debug/net48/TorroRa.exe"

@@ -389,7 +389,7 @@ Public Class Form1
 
         Select Case InstallStep
 
-            Case 2
+            Case 2, 3
                 BackButton.Enabled = False
                 ProgressBar1.Visible = False
 
