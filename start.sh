@@ -7,6 +7,8 @@ root=$(cd "$(dirname "$0")" && pwd)
 run=$(realpath -m "${1:-$HOME/torrora-run}")
 dotnet build -v q "$root/src"
 "$root/stubs/windows-host.sh" "$run"
-trap 'cd / && umount "$run"' EXIT
+"$root/stubs/download-server.sh" &
+server=$!
+trap 'kill $server; cd / && umount "$run"' EXIT
 cd "$run"
 MONO_REGISTRY_PATH=$run/registry mono "$root/src/bin/Debug/net48/TorroRa.exe"

@@ -241,7 +241,7 @@ Public Class Form1
                 ProgressBar1.Visible = True
                 Application.DoEvents()
                 Try
-                    Kill("c:\Ralmeno\OneApp\RalmenoOneApp setup.exe")
+                    Kill("c:\Ralmeno\OneApp\RalmenoOneApp Setup.exe")
                 Catch ex As Exception
 
                 End Try

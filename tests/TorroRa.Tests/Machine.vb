@@ -1,5 +1,5 @@
-' The machine that the tests run the wizard on: a run folder laid out by stubs/windows-host.sh,
-' as the README's start does, made fresh for each test.
+' The machine that the tests run the wizard on, as the README's start makes it: a run folder laid
+' out by stubs/windows-host.sh, made fresh for each test, and the download stand-in.
 <CollectionDefinition("Machine")>
 Public Class Machine
     Implements ICollectionFixture(Of Machine), IDisposable
@@ -7,11 +7,22 @@ Public Class Machine
     Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."))
     Public ReadOnly Run As String = Path.Combine(Path.GetTempPath(), "torrora-tests-" & Process.GetCurrentProcess().Id)
     Const UninstallKey As String = "SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall"
+    Private ReadOnly DownloadServer As Process
 
     Public Sub New()
         Execute("bash", $"""{Root}/stubs/windows-host.sh"" ""{Run}""")
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Run, "registry"))
         Directory.SetCurrentDirectory(Run)
+        DownloadServer = Process.Start(New ProcessStartInfo("bash", $"""{Root}/stubs/download-server.sh""") With {.UseShellExecute = False})
+        For attempt As Integer = 1 To 300
+            Try
+                Using client As New Net.Sockets.TcpClient("127.0.0.1", 443)
+                End Using
+                Exit For
+            Catch ex As Net.Sockets.SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
     End Sub
 
     Public Sub Execute(command As String, arguments As String)
@@ -63,6 +74,8 @@ Public Class Machine
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Execute("kill", DownloadServer.Id.ToString())
+        DownloadServer.WaitForExit()
         Directory.SetCurrentDirectory(Path.GetTempPath())
         Execute("umount", Run)
     End Sub
