@@ -54,9 +54,8 @@ Public Class InstallTests
 
     <Fact>
     Public Sub CancelEndsTheWizard()
-        Using wizard = Process.Start(New ProcessStartInfo("mono", $"""{GetType(Form1).Assembly.Location}""") With {.UseShellExecute = False})
-            ' the focus starts on Cancel
-            Machine.Execute("timeout", "30 xdotool search --sync --name ^Form1$ windowfocus --sync key space")
+        Using wizard = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TorroRa.exe")}""") With {.UseShellExecute = False})
+            Machine.Execute("timeout", "30 xdotool search --sync --onlyvisible --name ^Cancel$ mousemove --window %1 10 10 click 1")
             Assert.True(wizard.WaitForExit(30000))
             Assert.Equal(0, wizard.ExitCode)
         End Using

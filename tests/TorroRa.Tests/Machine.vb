@@ -32,8 +32,10 @@ Public Class Machine
         End Using
     End Sub
 
-    ' Removes what an earlier test left in the run folder and the registry.
+    ' Removes what an earlier test left: its wizard's windows on the display, files in the run
+    ' folder and entries in the registry.
     Public Sub Reset()
+        Application.DoEvents()
         For Each entry As String In Directory.GetFileSystemEntries(Run, "?:\Ralmeno*")
             If Directory.Exists(entry) Then Directory.Delete(entry) Else File.Delete(entry)
         Next
