@@ -83,6 +83,8 @@ Public Class Form1
                         password.AppendChar(C)
                     Next
                     processInfo.Password = password
+                    processInfo.UseShellExecute = False
+                    processInfo.FileName = Application.ExecutablePath
 
                 End If
                 processInfo.Verb = "runas"
@@ -106,10 +108,10 @@ Public Class Form1
     Private Sub NextButton_Click(sender As Object, e As EventArgs) Handles NextButton.Click
 
         Dim fileReq As WebRequest
-        Dim fileResp As WebResponse
+        Dim fileResp As WebResponse = Nothing
 
         Dim reader As BinaryReader
-        Dim writer As BinaryWriter
+        Dim writer As BinaryWriter = Nothing
         Dim fs As Stream
         Dim outFile As Stream
         Dim setupBytes(1000) As Byte
@@ -167,7 +169,7 @@ Public Class Form1
                     Using regKeyUninstall As Microsoft.Win32.RegistryKey = _
                       Microsoft.Win32.Registry.LocalMachine.OpenSubKey(StrUninstall)
                         Dim nLength As Integer = 0
-                        For Each sName As String In regKeyUninstall.GetSubKeyNames()
+                        For Each sName As String In If(regKeyUninstall?.GetSubKeyNames(), New String() {})
                             Using regKey As Microsoft.Win32.RegistryKey = regKeyUninstall.OpenSubKey(sName)
                                 Try
 
@@ -237,6 +239,7 @@ Public Class Form1
             Case 3
                 InstallInstructions.Text = "Downloading the install files (1 of 2)"
                 InstallStep = 4
+                NextButton.Enabled = False
                 ProgressBar1.Value = 0
                 ProgressBar1.Visible = True
                 Application.DoEvents()
@@ -252,92 +255,104 @@ Public Class Form1
 
                 End Try
 
-                fileReq = WebRequest.Create("https://downloads.example/Ralmeno OneApp/RalmenoOneApp.msi")
+                Try
+                    fileReq = WebRequest.Create("https://downloads.example/Ralmeno OneApp/RalmenoOneApp.msi")
 
-                fileReq.Timeout = 120000
+                    fileReq.Timeout = 120000
 
-                fileResp = fileReq.GetResponse()
-                If fileResp.ContentLength < 0 Then
+                    fileResp = fileReq.GetResponse()
+                    If fileResp.ContentLength < 0 Then
 
-                    ProgressBar1.Maximum = 100000
+                        ProgressBar1.Maximum = 100000
 
-                Else
-                    ProgressBar1.Maximum = fileResp.ContentLength
+                    Else
+                        ProgressBar1.Maximum = fileResp.ContentLength
 
-                End If
+                    End If
 
-                fs = fileResp.GetResponseStream
-                reader = New BinaryReader(fs)
+                    fs = fileResp.GetResponseStream
+                    reader = New BinaryReader(fs)
 
-                outFile = New FileStream("c:\Ralmeno\OneApp\RalmenoOneApp.msi", FileMode.CreateNew)
-                writer = New BinaryWriter(outFile)
-
-                setupBytes = reader.ReadBytes(1000)
-
-                Do While setupBytes.Length > 0
-                    Try
-                        ProgressBar1.Value = ProgressBar1.Value + 1000
-                    Catch ex As Exception
-
-                    End Try
-
-                    writer.Write(setupBytes)
+                    outFile = New FileStream("c:\Ralmeno\OneApp\RalmenoOneApp.msi", FileMode.CreateNew)
+                    writer = New BinaryWriter(outFile)
 
                     setupBytes = reader.ReadBytes(1000)
+
+                    Do While setupBytes.Length > 0
+                        Try
+                            ProgressBar1.Value = ProgressBar1.Value + 1000
+                        Catch ex As Exception
+
+                        End Try
+
+                        writer.Write(setupBytes)
+
+                        setupBytes = reader.ReadBytes(1000)
+                        Application.DoEvents()
+                    Loop
+
+                    writer.Close()
+                    outFile.Close()
+                    fileResp.Close()
                     Application.DoEvents()
-                Loop
+                    InstallInstructions.Text = "Downloading the install files (2 of 2)"
+                    ProgressBar1.Value = 0
+                    Application.DoEvents()
+                    fileReq = WebRequest.Create("https://downloads.example/Ralmeno OneApp/setup.exe")
 
-                writer.Close()
-                outFile.Close()
-                fileResp.Close()
-                Application.DoEvents()
-                InstallInstructions.Text = "Downloading the install files (2 of 2)"
-                ProgressBar1.Value = 0
-                Application.DoEvents()
-                fileReq = WebRequest.Create("https://downloads.example/Ralmeno OneApp/setup.exe")
+                    fileReq.Timeout = 120000
 
-                fileReq.Timeout = 120000
+                    fileResp = fileReq.GetResponse()
+                    If fileResp.ContentLength < 0 Then
 
-                fileResp = fileReq.GetResponse()
-                If fileResp.ContentLength < 0 Then
+                        ProgressBar1.Maximum = 100000
 
-                    ProgressBar1.Maximum = 100000
+                    Else
+                        ProgressBar1.Maximum = fileResp.ContentLength
 
-                Else
-                    ProgressBar1.Maximum = fileResp.ContentLength
+                    End If
+                    Application.DoEvents()
 
-                End If
-                Application.DoEvents()
+                    fs = fileResp.GetResponseStream
+                    reader = New BinaryReader(fs)
 
-                fs = fileResp.GetResponseStream
-                reader = New BinaryReader(fs)
-
-                outFile = New FileStream("c:\Ralmeno\OneApp\RalmenoOneApp Setup.exe", FileMode.CreateNew)
-                writer = New BinaryWriter(outFile)
-
-                setupBytes = reader.ReadBytes(1000)
-
-                Do While setupBytes.Length > 0
-                    Try
-                        ProgressBar1.Value = ProgressBar1.Value + 1000
-                    Catch ex As Exception
-
-                    End Try
-
-                    writer.Write(setupBytes)
+                    outFile = New FileStream("c:\Ralmeno\OneApp\RalmenoOneApp Setup.exe", FileMode.CreateNew)
+                    writer = New BinaryWriter(outFile)
 
                     setupBytes = reader.ReadBytes(1000)
-                    Application.DoEvents()
-                Loop
 
-                writer.Close()
-                outFile.Close()
-                fileResp.Close()
+                    Do While setupBytes.Length > 0
+                        Try
+                            ProgressBar1.Value = ProgressBar1.Value + 1000
+                        Catch ex As Exception
+
+                        End Try
+
+                        writer.Write(setupBytes)
+
+                        setupBytes = reader.ReadBytes(1000)
+                        Application.DoEvents()
+                    Loop
+
+                    writer.Close()
+                    outFile.Close()
+                    fileResp.Close()
+                Catch ex As Exception
+                    ProgressBar1.Visible = False
+                    InstallInstructions.Text = $"The download of the installation files failed ({ex.Message}).  Click the ""Next"" button to try again."
+                    InstallStep = 3
+                    NextButton.Enabled = True
+                    Exit Sub
+                Finally
+                    If writer IsNot Nothing Then writer.Close()
+                    If fileResp IsNot Nothing Then fileResp.Close()
+                End Try
                 ProgressBar1.Value = ProgressBar1.Maximum
 
                 NextButton_Click(sender, e)
             Case 4
                 ProgressBar1.Visible = False
+                NextButton.Enabled = True
                 InstallInstructions.Text = "The download of the installation files has completed.  Click the ""Next"" buton to install the lastest version of the Ralmeno OneApp"
                 InstallStep = 5
             Case 5
@@ -374,6 +389,11 @@ Public Class Form1
                 aProcess.Start()
 
                 aProcess.WaitForExit()
+                If aProcess.ExitCode <> 0 Then
+                    InstallInstructions.Text = $"The Ralmeno OneApp setup did not complete (exit code {aProcess.ExitCode}).  Click the ""Next"" button to try again."
+                    InstallStep = 5
+                    Exit Sub
+                End If
 
                 NextButton_Click(sender, e)
             Case 6

@@ -27,6 +27,32 @@ Public Class InstallTests
     End Sub
 
     <Fact>
+    Public Sub NextClickedAgainDuringTheDownloadRunsNoSetup()
+        Using wizard = Machine.Start()
+            ClickNext(wizard, 1)
+            Dim nextButton = Machine.Button(wizard, "NextButton")
+            ' the second click waits in the queue, which the download's DoEvents empties
+            wizard.BeginInvoke(New Action(AddressOf nextButton.PerformClick))
+            nextButton.PerformClick()
+            Assert.StartsWith(Completed, Machine.Instructions(wizard))
+            Assert.Empty(Machine.Log())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFailedDownloadCanBeTriedAgain()
+        Using wizard = Machine.Start()
+            ClickNext(wizard, 1)
+            Directory.CreateDirectory("c:\Ralmeno\OneApp\RalmenoOneApp Setup.exe")
+            ClickNext(wizard, 1)
+            Assert.StartsWith("The download of the installation files failed", Machine.Instructions(wizard))
+            Directory.Delete("c:\Ralmeno\OneApp\RalmenoOneApp Setup.exe")
+            ClickNext(wizard, 1)
+            Assert.StartsWith(Completed, Machine.Instructions(wizard))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NextRunsTheSetupAndBackReturnsToTheInstallPrompt()
         Using wizard = Machine.Start()
             ClickNext(wizard, 3)
