@@ -41,7 +41,7 @@ Public Class Form1
 
         End Try
 
-        If Dir("c:\Ralmeno\OneApp\RalmenoOneApp.msi", 0) > "" Then
+        If Dir("c:\Ralmeno\OneApp\RalmenoOneApp.msi", FileAttribute.Normal) > "" Then
             InstallInstructions.Text = $"It appears as though the Ralmeno OneApp is currently installed.  Click the ""Next"" button to repair the currently installed version or to check for the latest version."
 
         Else
@@ -123,7 +123,7 @@ Public Class Form1
                 InstallInstructions.Text = $"Uninstalling previous version of the Annawware OneApp"
                 InstallStep = 2
                 Application.DoEvents()
-                If Dir("c:\Ralmeno\OneApp\RalmenoOneApp.msi", 0) > "" Then
+                If Dir("c:\Ralmeno\OneApp\RalmenoOneApp.msi", FileAttribute.Normal) > "" Then
                     Application.DoEvents()
                     Dim proc As New ProcessStartInfo()
                     Dim aProcess As New Process()
@@ -414,7 +414,7 @@ Public Class Form1
                 ProgressBar1.Visible = False
 
 
-                If Dir("c:\Ralmeno\OneApp\RalmenoOneApp.msi", 0) > "" Then
+                If Dir("c:\Ralmeno\OneApp\RalmenoOneApp.msi", FileAttribute.Normal) > "" Then
 
                     InstallInstructions.Text = $"It appears as though the Ralmeno OneApp is currently installed.  Click the ""Next"" button to repair the currently installed version or to check for the latest version."
 
