@@ -10,12 +10,10 @@ Public Class Form1
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
 
-        Dim MyCallBack As New System.Net.Security.RemoteCertificateValidationCallback(AddressOf Me.ValidateCertificate)
-        System.Net.ServicePointManager.ServerCertificateValidationCallback = MyCallBack
+        System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf Me.ValidateCertificate
 
 
-        Dim current As System.Security.Principal.WindowsIdentity = System.Security.Principal.WindowsIdentity.GetCurrent()
-        Dim principal As System.Security.Principal.WindowsPrincipal = New System.Security.Principal.WindowsPrincipal(current)
+        Dim principal As System.Security.Principal.WindowsPrincipal = New System.Security.Principal.WindowsPrincipal(System.Security.Principal.WindowsIdentity.GetCurrent())
         My.User.InitializeWithWindowsUser()
         Dim parts() As String
         parts = Split(My.User.Name, "\")
@@ -168,7 +166,6 @@ Public Class Form1
                     ' List all uninstall programs from the registry
                     Using regKeyUninstall As Microsoft.Win32.RegistryKey = _
                       Microsoft.Win32.Registry.LocalMachine.OpenSubKey(StrUninstall)
-                        Dim nLength As Integer = 0
                         For Each sName As String In If(regKeyUninstall?.GetSubKeyNames(), New String() {})
                             Using regKey As Microsoft.Win32.RegistryKey = regKeyUninstall.OpenSubKey(sName)
                                 Try
@@ -221,8 +218,6 @@ Public Class Form1
 
 
                             End Using
-
-                            nLength += 1
                         Next
 
                     End Using
